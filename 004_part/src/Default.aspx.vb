@@ -21,7 +21,7 @@ Partial Public Class _Default
     End Sub
     Protected Sub ImageButton2_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ImageButton2.Click
         Session("DefaultError") = ""
-        Response.Redirect("changepassword.aspx", False)
+        Response.Redirect("ChangePassword.aspx", False)
 
     End Sub
     Protected Sub ImageButton6_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ImageButton6.Click
@@ -37,7 +37,7 @@ Partial Public Class _Default
     End Sub
     Protected Sub ImageButton5_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ImageButton5.Click
         Session("DefaultError") = ""
-        Response.Redirect("secure/viewlog.aspx", False)
+        Response.Redirect("secure/ViewLog.aspx", False)
 
     End Sub
 

@@ -18,7 +18,7 @@ Public Class endsession
         Session.Abandon()
         ' False lets the request finish without the thread abort that ending the response would
         ' raise.
-        Response.Redirect("~/Login.aspx?Returnurl=secure/SearchUsers.aspx", False)
+        Response.Redirect("~/login.aspx?Returnurl=secure/SearchUsers.aspx", False)
     End Sub
 
 End Class

@@ -98,7 +98,7 @@ Public Class secure_SearchUsers
                         lblError.Text = ""
                         ' False keeps the redirect from throwing, so the search below still
                         ' refreshes the grid in this request.
-                        Response.Redirect("Reset.aspx", False)
+                        Response.Redirect("reset.aspx", False)
                     Else
                         lblError.Text = "Access Denied"
                     End If

@@ -132,35 +132,35 @@ Partial Class secure_Reset
             'make reset panel disabled if not user being modified
             If SelectedUser.Length = 0 Then
                 Me.PanelUserReset.Enabled = False
-                btnChangePW.ImageUrl = "~/images/ResetPasswordDisabled.gif"
+                btnChangePW.ImageUrl = "~/Images/ResetPasswordDisabled.gif"
                 btnChangePW.Enabled = False
                 Me.lblReset.ForeColor = Color.Gray
             Else
                 Me.PanelUserReset.Enabled = True
-                btnChangePW.ImageUrl = "~/images/ResetPassword.gif"
+                btnChangePW.ImageUrl = "~/Images/ResetPassword.gif"
                 btnChangePW.Enabled = True
                 Me.lblReset.ForeColor = Color.Black
             End If
 
             If Userlocked Then
                 Me.PanelUnlock.Enabled = True
-                btnUnlock.ImageUrl = "~/images/UserUnlock.gif"
+                btnUnlock.ImageUrl = "~/Images/UserUnlock.gif"
                 btnUnlock.Enabled = True
                 Me.lblUnlock.ForeColor = Color.Black
             Else
                 Me.PanelUnlock.Enabled = False
-                btnUnlock.ImageUrl = "~/images/UserUnlockDisabled.gif"
+                btnUnlock.ImageUrl = "~/Images/UserUnlockDisabled.gif"
                 btnUnlock.Enabled = False
                 Me.lblUnlock.ForeColor = Color.Gray
             End If
             If Not UserEnabled Then
                 Me.PanelEnable.Enabled = True
-                btnEnable.ImageUrl = "~/images/UserEnable.gif"
+                btnEnable.ImageUrl = "~/Images/UserEnable.gif"
                 btnEnable.Enabled = True
                 Me.lblEnable.ForeColor = Color.Black
             Else
                 Me.PanelEnable.Enabled = False
-                btnEnable.ImageUrl = "~/images/UserEnableDisabled.gif"
+                btnEnable.ImageUrl = "~/Images/UserEnableDisabled.gif"
                 btnEnable.Enabled = False
                 Me.lblEnable.ForeColor = Color.Gray
             End If
