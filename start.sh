@@ -19,6 +19,9 @@ stop
 [ "$1" = "stop" ] && exit 0
 
 dotnet build "$site/App.vbproj" -nologo -v q >/dev/null
+# The directory stand-in works on a copy of its seed, named by SECURITY_DIRECTORY.
+export SECURITY_DIRECTORY="${SECURITY_DIRECTORY:-$run/directory.ldif}"
+[ -f "$SECURITY_DIRECTORY" ] || cp "$top/stubs/DirectoryServices/seed.ldif" "$SECURITY_DIRECTORY"
 # Every Windows machine has HKLM\SOFTWARE\Microsoft; Mono's registry has to be given it.
 mkdir -p /etc/mono/registry/LocalMachine/software/microsoft
 
