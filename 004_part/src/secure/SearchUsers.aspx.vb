@@ -60,7 +60,7 @@ Public Class secure_SearchUsers
             ' The empty typed table gives the grid its columns before any search.
             dt = New dsUser.UsersDataTable
 
-            GridView1.DataSource = dt
+            GridView1.DataSource = dt.DefaultView
             GridView1.DataBind()
             GridView1.Enabled = False
 
@@ -180,7 +180,7 @@ Public Class secure_SearchUsers
     Protected Sub GridView1_Sorting(ByVal sender As Object, ByVal e As GridViewSortEventArgs) Handles GridView1.Sorting
         ' Sorts the cached results and makes no directory call.
         dt.DefaultView.Sort = e.SortExpression + " " + GetSortDirection(e.SortExpression)
-        GridView1.DataSource = dt
+        GridView1.DataSource = dt.DefaultView
         GridView1.DataBind()
         ' Binding recreates the rows enabled, so permissions must be applied again after every
         ' DataBind.
@@ -229,7 +229,7 @@ Public Class secure_SearchUsers
 
             GridView1.Enabled = True
         End If
-        GridView1.DataSource = dt
+        GridView1.DataSource = dt.DefaultView
         GridView1.DataBind()
         ViewState("mydata") = dt
         disablerows()
@@ -312,7 +312,7 @@ Public Class secure_SearchUsers
     Protected Sub GridView1_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GridView1.PageIndexChanging
         GridView1.PageIndex = e.NewPageIndex
         ' dt holds the cached results from ViewState, so paging does not repeat the search.
-        GridView1.DataSource = dt
+        GridView1.DataSource = dt.DefaultView
         GridView1.DataBind()
         disablerows()
     End Sub
