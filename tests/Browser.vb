@@ -1,4 +1,3 @@
-Imports System.Collections.Generic
 Imports System.Net
 
 ''' <summary>
@@ -80,9 +79,9 @@ Public Class Browser
 
     ''' <summary>The name attribute of the control whose name ends with the given ID.</summary>
     Private Function FullName(ByVal id As String) As String
-        Dim found As Match = Regex.Match(Html, "name=""([^""]*\$)?" & Regex.Escape(id) & """")
+        Dim found As Match = Regex.Match(Html, "(?:name=""|__doPostBack\(&#39;)((?:[^""&]*\$)?" & Regex.Escape(id) & ")(?:""|&#39;)")
         If Not found.Success Then Throw New ArgumentException("No control " & id & " on " & Url.ToString())
-        Return found.Value.Substring(6, found.Value.Length - 7)
+        Return found.Groups(1).Value
     End Function
 
     ''' <summary>The text of the element whose ID ends with the given one.</summary>

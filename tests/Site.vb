@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.IO
 
 ''' <summary>
@@ -35,9 +34,81 @@ Public Class SiteFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         RunStart("stop")
     End Sub
+
+    Public Shared ReadOnly DirectoryCopy As String = Path.Combine(RunFolder, "directory.ldif")
+    Public Shared ReadOnly WebConfig As String = Path.Combine(SiteFolder, "web.config")
+    Public Shared ReadOnly ActionLog As String = Path.Combine(SiteFolder, "\application.log")
+    Public Shared ReadOnly PolicyFile As String = Path.Combine(SiteFolder, "App_Data", "domainpolicy.xml")
+
+    ''' <summary>Runs the action on the site started with web.config changed by edit, then restores both.</summary>
+    Public Shared Sub WithWebConfig(ByVal edit As Func(Of String, String), ByVal action As Action)
+        Dim original As String = File.ReadAllText(WebConfig)
+        Try
+            File.WriteAllText(WebConfig, edit(original))
+            RunStart("")
+            action()
+        Finally
+            File.WriteAllText(WebConfig, original)
+            RunStart("")
+        End Try
+    End Sub
+
+    Public Shared Function SetAppSetting(ByVal config As String, ByVal key As String, ByVal value As String) As String
+        Return Regex.Replace(config, "(<add key=""" & Regex.Escape(key) & """ value="")[^""]*", "${1}" & value)
+    End Function
+
+    ''' <summary>An attribute of an account as the directory copy holds it now.</summary>
+    Public Shared Function DirectoryValue(ByVal account As String, ByVal attribute As String) As String
+        For Each block As String In File.ReadAllText(DirectoryCopy).Split(New String() {vbLf & vbLf}, StringSplitOptions.RemoveEmptyEntries)
+            If Regex.IsMatch(block, "^sAMAccountName: " & account & "$", RegexOptions.Multiline) Then
+                Return Regex.Match(block, "^" & attribute & ": (.*)$", RegexOptions.Multiline).Groups(1).Value.Trim()
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Writes App_Data/domainpolicy.xml and .xsd as the Permissions page does: pairs of entity and permission.</summary>
+    Public Shared Sub WritePolicy(ByVal ParamArray pairs() As String)
+        Dim table As New DataTable("domainpolicy")
+        table.Columns.Add("EntityName")
+        table.Columns.Add("Permission")
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            table.Rows.Add(pairs(i), pairs(i + 1))
+        Next
+        table.WriteXml(PolicyFile)
+        table.WriteXmlSchema(Path.ChangeExtension(PolicyFile, ".xsd"))
+    End Sub
+
+    Public Shared Function LogLines() As String()
+        Return If(File.Exists(ActionLog), File.ReadAllLines(ActionLog), New String() {})
+    End Function
 End Class
 
 <CollectionDefinition("Site")>
 Public Class SiteCollection
     Implements ICollectionFixture(Of SiteFixture)
+End Class
+
+''' <summary>Each test starts on the seed directory and without a permissions file.</summary>
+<Collection("Site")>
+Public MustInherit Class SiteTest
+    Protected Sub New()
+        File.Copy(Path.Combine(SiteFixture.Root, "stubs", "DirectoryServices", "seed.ldif"), SiteFixture.DirectoryCopy, True)
+        File.Delete(SiteFixture.PolicyFile)
+        File.Delete(Path.ChangeExtension(SiteFixture.PolicyFile, ".xsd"))
+    End Sub
+
+    Protected Shared Function SignedIn(ByVal user As String, ByVal password As String) As Browser
+        Dim browser As New Browser()
+        browser.SignIn(user, password)
+        Return browser
+    End Function
+
+    Protected Shared Function Administrator() As Browser
+        Return SignedIn("administrator", "Adm1n#Pass")
+    End Function
+
+    Protected Shared Function HelpDesk() As Browser
+        Return SignedIn("helpdesk", "Help#Desk1")
+    End Function
 End Class

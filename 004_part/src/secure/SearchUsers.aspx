@@ -11,7 +11,7 @@
     <asp:Label ID="lblError" runat="server" ForeColor="Red" />
     <asp:Label ID="Label1" runat="server" Text="Results:" /> <asp:Label ID="lblRowCount" runat="server" /><br />
     <asp:Label ID="lblOCRError" runat="server" ForeColor="Red" />
-    <asp:GridView ID="GridView1" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="10">
+    <asp:GridView ID="GridView1" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" PageSize="5">
         <Columns>
             <asp:TemplateField HeaderText="User Name" SortExpression="User Name">
                 <ItemTemplate><asp:Label ID="lblUserName" runat="server" Text='<%# Eval("User Name") %>' /></ItemTemplate>
