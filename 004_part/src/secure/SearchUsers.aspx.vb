@@ -213,12 +213,12 @@ Public Class secure_SearchUsers
     Protected Sub btnSearch_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSearch.Click
         Dim strErr As String = ""
         dt = New System.Data.DataTable
-        lblError.Text = ""
+        If sender Is btnSearch Then lblError.Text = ""
         ' An empty or non-numeric limit throws FormatException, and nothing here catches it.
         dt = obAdsi.GetUsersList(txtUserName.Text, txtFirstName.Text, txtLastName.Text, strErr, Int32.Parse(txtLimit.Text + ""))
         If strErr.Length > 0 Then
             lblError.Text = strErr
-        Else
+        ElseIf sender Is btnSearch Then
             lblError.Text = ""
         End If
         If dt.Rows.Count = 0 Then
