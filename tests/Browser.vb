@@ -22,7 +22,7 @@ Public Class Browser
         Return Submit("btnLogin", "txtUserID", user, "txtPassword", password)
     End Function
 
-    ''' <summary>Clicks the named button; fields are pairs of a control's ID and its new value.</summary>
+    ''' <summary>Clicks the named button; fields are pairs of a control's ID and its new value (Nothing: not sent).</summary>
     Public Function Submit(ByVal button As String, ByVal ParamArray fields() As String) As String
         Return Post(button, Nothing, fields)
     End Function
@@ -57,6 +57,7 @@ Public Class Browser
         Next
         For i As Integer = 0 To fields.Length - 1 Step 2
             values(FullName(fields(i))) = fields(i + 1)
+            If fields(i + 1) Is Nothing Then values.Remove(FullName(fields(i)))
         Next
         If target IsNot Nothing Then values("__EVENTTARGET") = FullName(target)
         If button IsNot Nothing Then
