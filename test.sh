@@ -2,6 +2,7 @@
 # Builds everything and runs the tests under Mono; ends with "N passed, N failed".
 set -e
 cd "$(dirname "$0")"
+mkdir -p .run
 dotnet build Security.slnx -nologo -v q
 set +e
 mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Security.Tests.dll -noshadow -parallel none -xml .run/results.xml "$@"

@@ -47,6 +47,7 @@ Namespace System.DirectoryServices
         Private _path As String = ""
         Private _properties As PropertyCollection
         Private _unlock As Boolean
+        Private _created As DirectoryObject
         Friend Username As String
         Friend Password As String
         Friend AuthenticationType As AuthenticationTypes = AuthenticationTypes.Secure
@@ -106,13 +107,16 @@ Namespace System.DirectoryServices
             End Get
         End Property
 
+        ''' <summary>IIS:// paths are served from the metabase file, the others from the directory file.</summary>
         Friend ReadOnly Property StoreFile() As String
             Get
+                If _path.StartsWith("IIS:", StringComparison.OrdinalIgnoreCase) Then Return DirectoryStore.MetabaseFile
                 Return DirectoryStore.DirectoryFile
             End Get
         End Property
 
         Private Function Fetch(ByVal objects As List(Of DirectoryObject)) As DirectoryObject
+            If _created IsNot Nothing Then Return _created
             DirectoryStore.Authenticate(objects, Username, Password)
             Dim item As DirectoryObject = DirectoryStore.Find(objects, Dn)
             If item Is Nothing Then Throw New COMException("There is no such object on the server." & vbCrLf, &H80072030)
@@ -150,6 +154,17 @@ Namespace System.DirectoryServices
                         Return DirectoryStore.Read(StoreFile, Function(objects) Fetch(objects).Values("memberOf").ConvertAll(Function(group) New DirectoryEntry(Prefix & group, Username, Password, AuthenticationType)))
                     Case "setpassword"
                         Return DirectoryStore.Use(StoreFile, Function(objects) SetPassword(Fetch(objects), objects, CStr(args(0))))
+                    Case "create"
+                        Dim child As New DirectoryEntry(_path & "/" & CStr(args(1)), Username, Password, AuthenticationType)
+                        If DirectoryStore.Read(StoreFile, Function(objects) DirectoryStore.Find(objects, child.Dn)) IsNot Nothing Then
+                            Throw New COMException("Cannot create a file when that file already exists.", &H800700B7)
+                        End If
+                        child._created = New DirectoryObject With {.Dn = child.Dn}
+                        child._created.Attributes("KeyType") = New List(Of String) From {CStr(args(0))}
+                        Return child
+                    Case "setinfo"
+                        CommitChanges()
+                        Return Nothing
                     Case Else
                         Throw New COMException("Unknown name.", &H80020006)
                 End Select
@@ -180,6 +195,10 @@ Namespace System.DirectoryServices
             DirectoryStore.Use(StoreFile,
                 Function(objects)
                     Dim item As DirectoryObject = Fetch(objects)
+                    If _created IsNot Nothing Then
+                        If DirectoryStore.Find(objects, item.Dn) IsNot Nothing Then Throw New COMException("Cannot create a file when that file already exists.", &H800700B7)
+                        objects.Add(item)
+                    End If
                     If _properties IsNot Nothing Then
                         For Each name As String In _properties.ChangedNames()
                             Dim texts As List(Of String) = _properties(name).Texts()
@@ -197,6 +216,7 @@ Namespace System.DirectoryServices
                 End Function)
             _properties = Nothing
             _unlock = False
+            _created = Nothing
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

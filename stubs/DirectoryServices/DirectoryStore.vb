@@ -1,6 +1,7 @@
-' Stand-in for Active Directory: the directory kept in an LDIF file.
-' The file is the copy named by the environment variable SECURITY_DIRECTORY (start.sh makes it from
-' seed.ldif beside this file). Every call reads the file again when it has changed, and every change
+' Stand-in for Active Directory (and for the IIS metabase that IIS:// paths name): objects kept in
+' an LDIF file. The directory is the copy named by the environment variable SECURITY_DIRECTORY
+' (start.sh makes it from seed.ldif beside this file), the metabase the copy named by
+' SECURITY_METABASE. Every call reads the file again when it has changed, and every change
 ' writes it back, so other requests and processes see it.
 Imports System.IO
 Imports System.Globalization
@@ -64,6 +65,15 @@ Namespace System.DirectoryServices
             Get
                 Dim file As String = Environment.GetEnvironmentVariable("SECURITY_DIRECTORY")
                 If String.IsNullOrEmpty(file) Then Throw New COMException("The server is not operational. (SECURITY_DIRECTORY names no directory file)", &H8007203A)
+                Return file
+            End Get
+        End Property
+
+        ''' <summary>The IIS metabase that IIS:// paths name: the copy named by SECURITY_METABASE.</summary>
+        Public Shared ReadOnly Property MetabaseFile() As String
+            Get
+                Dim file As String = Environment.GetEnvironmentVariable("SECURITY_METABASE")
+                If String.IsNullOrEmpty(file) Then Throw New COMException("The system cannot find the path specified. (SECURITY_METABASE names no metabase file)", &H80070003)
                 Return file
             End Get
         End Property
