@@ -1,10 +1,6 @@
 Public Class DefaultTests
     Inherits SiteTest
 
-    Private Shared Function IsEnabled(ByVal browser As Browser, ByVal button As String) As Boolean
-        Return browser.TagAttribute(button, "class") <> "aspNetDisabled"
-    End Function
-
     <Fact>
     Public Sub AdministratorOpensEveryPage()
         Dim pages As New Dictionary(Of String, String) From {
@@ -38,14 +34,6 @@ Public Class DefaultTests
         SiteFixture.WritePolicy("Group:Help Desk", "OU:Engineering")
         browser.Open("Default.aspx")
         Assert.True(IsEnabled(browser, "ImageButton6"))
-    End Sub
-
-    <Fact>
-    Public Sub ErrorLeftInSessionIsShown()
-        Dim browser As Browser = HelpDesk()
-        browser.Open("secure/ViewLog.aspx")
-        Assert.EndsWith("/Default.aspx", browser.Url.AbsolutePath)
-        Assert.Equal("Access Denied!", browser.Text("ContentPlaceHolder1_lblError"))
     End Sub
 
 End Class

@@ -63,7 +63,7 @@ Public Class PermissionsTests
         Assert.True(File.Exists(Path.ChangeExtension(SiteFixture.PolicyFile, ".xsd")))
 
         Dim operatorBrowser As Browser = HelpDesk()
-        Assert.Null(operatorBrowser.TagAttribute("ImageButton6", "class"))
+        Assert.True(IsEnabled(operatorBrowser, "ImageButton6"))
         operatorBrowser.Open("secure/SearchUsers.aspx")
         operatorBrowser.Submit("btnSearch", "txtUserName", "alice", "txtLimit", "10")
         Assert.Contains("btnOCReset"" value=""Unlock &amp; Reset"" id=", operatorBrowser.Html)

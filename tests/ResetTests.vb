@@ -13,10 +13,6 @@ Public Class ResetTests
         Return browser
     End Function
 
-    Private Shared Function IsEnabled(ByVal browser As Browser, ByVal button As String) As Boolean
-        Return browser.TagAttribute(button, "class") <> "aspNetDisabled"
-    End Function
-
     <Fact>
     Public Sub UnlocksLockedUser()
         Dim browser As Browser = Modify("carol")

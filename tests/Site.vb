@@ -111,4 +111,9 @@ Public MustInherit Class SiteTest
     Protected Shared Function HelpDesk() As Browser
         Return SignedIn("helpdesk", "Help#Desk1")
     End Function
+
+    ''' <summary>Whether the page renders the control enabled (WebForms marks a disabled one with aspNetDisabled).</summary>
+    Protected Shared Function IsEnabled(ByVal browser As Browser, ByVal control As String) As Boolean
+        Return browser.TagAttribute(control, "class") <> "aspNetDisabled"
+    End Function
 End Class
