@@ -70,6 +70,24 @@ Public Class PermissionsTests
     End Sub
 
     <Fact>
+    Public Sub SaveAfterLastGrantWentKeepsWorking()
+        Dim browser As Browser = Administrator()
+        browser.Open("secure/Permissions.aspx")
+        browser.PostBack("lstUsers", "lstUsers", "Group:Help Desk")
+        browser.Submit("btnSelect", "ListBox1", "OU:Sales")
+        browser.Submit("btnSave")
+        browser.Open("secure/Permissions.aspx")
+        browser.PostBack("lstUsers", "lstUsers", "Group:Help Desk")
+        browser.Submit("btnRemove", "ListBox2", "OU:Sales")
+        browser.Submit("btnSave")
+        Assert.DoesNotContain("<Permission>", File.ReadAllText(SiteFixture.PolicyFile))
+        browser.PostBack("lstUsers", "lstUsers", "User:helpdesk")
+        browser.Submit("btnSelect", "ListBox1", "OU:Engineering")
+        browser.Submit("btnSave")
+        Assert.Equal({"User:helpdesk OU:Engineering"}, GridRows(browser))
+    End Sub
+
+    <Fact>
     Public Sub GridSortsAndPages()
         Dim pairs As New List(Of String)
         For i As Integer = 1 To 12

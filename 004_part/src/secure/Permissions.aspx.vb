@@ -128,7 +128,7 @@ Partial Class secure_Permissions
 
     Protected Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
         ' The placeholder row is recognised as exactly one row whose EntityName is empty.
-        If dt.Rows.Count = 1 And String.IsNullOrEmpty(dt.Rows(0)(0).ToString) Then
+        If dt.Rows.Count = 1 AndAlso String.IsNullOrEmpty(dt.Rows(0)(0).ToString) Then
             dt.Rows.RemoveAt(0)
         End If
 
