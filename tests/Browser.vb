@@ -9,8 +9,9 @@ Public Class Browser
     Public Property Html As String
     Public Property Url As Uri
 
-    Public Sub New()
-        _client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True})
+    ''' <summary>Without followRedirects, Html is the body of a redirect response itself.</summary>
+    Public Sub New(Optional ByVal followRedirects As Boolean = True)
+        _client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = followRedirects})
     End Sub
 
     Public Function Open(ByVal path As String) As String

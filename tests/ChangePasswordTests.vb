@@ -19,6 +19,9 @@ Public Class ChangePasswordTests
         browser = ForUser("nobody")
         Assert.Equal("No user found", browser.Text("lblStatus"))
         Assert.Equal("disabled", browser.TagAttribute("txtPassword", "disabled"))
+        browser.Open("ChangePassword.aspx?UserName=alice")
+        browser.PostBack("txtUserName", "txtUserName", "helpdesk")
+        Assert.Equal("Policy: PSO: HelpDeskPSO", browser.Text("lblPolicy"))
     End Sub
 
     <Fact>

@@ -36,4 +36,13 @@ Public Class DefaultTests
         Assert.True(IsEnabled(browser, "ImageButton6"))
     End Sub
 
+    <Fact>
+    Public Sub VisitorGetsNoAdministratorOrResetRights()
+        Dim browser As New Browser()
+        browser.Open("Default.aspx")
+        For Each button As String In {"ImageButton4", "ImageButton5", "ImageButton6", "ImageButton7"}
+            Assert.False(IsEnabled(browser, button), button)
+        Next
+    End Sub
+
 End Class

@@ -27,6 +27,11 @@ Public Class PermissionsTests
         browser.Open("secure/Permissions.aspx")
         Assert.EndsWith("/Default.aspx", browser.Url.AbsolutePath)
         Assert.Equal("Access Denied!", browser.Text("ContentPlaceHolder1_lblError"))
+        Dim page As Browser = Administrator()
+        page.Open("secure/Permissions.aspx")
+        browser = HelpDeskOn(page)
+        browser.PostBack("lstUsers", "lstUsers", "Group:Help Desk")
+        Assert.DoesNotContain("OU:Engineering", browser.Html)
     End Sub
 
     <Fact>

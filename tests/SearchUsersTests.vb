@@ -48,6 +48,8 @@ Public Class SearchUsersTests
         Assert.Equal({"administrator off E", "alice off E"}, Search(browser, "", "", "", "2"))
         Assert.Empty(Search(browser, "a*(b", "", "", "100"))
         Assert.Equal("0 Records found!", browser.Text("lblRowCount"))
+        Search(browser, "", "", "", "")
+        Assert.Equal("Limit must be a whole number.", browser.Text("ContentPlaceHolder1_lblError"))
     End Sub
 
     <Fact>
@@ -60,6 +62,9 @@ Public Class SearchUsersTests
         Assert.Equal({"alice off E", "dave off EX", "erin off EP"}, Rows(browser))
         browser.PostBack("GridView1", "__EVENTARGUMENT", "Sort$User Name")
         Assert.Equal({"erin off EP", "dave off EX", "alice off E"}, Rows(browser))
+        Assert.Equal({"helpdesk", "gina", "frank", "erin", "dave"}, Search(browser, "", "", "", "100").Select(Function(row) row.Split(" "c)(0)))
+        browser.PostBack("GridView1", "__EVENTARGUMENT", "Page$2")
+        Assert.Equal({"carol", "bob", "alice", "administrator"}, Rows(browser).Select(Function(row) row.Split(" "c)(0)))
     End Sub
 
     <Fact>

@@ -112,6 +112,15 @@ Public MustInherit Class SiteTest
         Return SignedIn("helpdesk", "Help#Desk1")
     End Function
 
+    ''' <summary>The help desk, not following redirects, holding the page that another browser has open.</summary>
+    Protected Shared Function HelpDeskOn(ByVal page As Browser) As Browser
+        Dim browser As New Browser(False)
+        browser.SignIn("helpdesk", "Help#Desk1")
+        browser.Html = page.Html
+        browser.Url = page.Url
+        Return browser
+    End Function
+
     ''' <summary>Whether the page renders the control enabled (WebForms marks a disabled one with aspNetDisabled).</summary>
     Protected Shared Function IsEnabled(ByVal browser As Browser, ByVal control As String) As Boolean
         Return browser.TagAttribute(control, "class") <> "aspNetDisabled"

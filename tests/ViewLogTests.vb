@@ -28,7 +28,7 @@ Public Class ViewLogTests
             browser.PostBack("GridView1", "__EVENTARGUMENT", "Sort$User Name")
             Assert.Equal("user25", FirstColumn(browser, 2)(0))
             browser.PostBack("GridView1", "__EVENTARGUMENT", "Page$2")
-            Assert.Equal({"user21", "user22", "user23", "user24", "user25"}, FirstColumn(browser, 2))
+            Assert.Equal({"user05", "user04", "user03", "user02", "user01"}, FirstColumn(browser, 2))
         Finally
             File.WriteAllLines(SiteFixture.ActionLog, saved)
         End Try
@@ -40,6 +40,17 @@ Public Class ViewLogTests
         browser.Open("secure/ViewLog.aspx")
         Assert.EndsWith("/Default.aspx", browser.Url.AbsolutePath)
         Assert.Equal("Access Denied!", browser.Text("ContentPlaceHolder1_lblError"))
+        Dim saved As String() = SiteFixture.LogLines()
+        Try
+            File.WriteAllLines(SiteFixture.ActionLog, {"12/16/2026 10:00:00,administrator,Unlock Account,secretTarget"})
+            Dim page As Browser = Administrator()
+            page.Open("secure/ViewLog.aspx")
+            browser = HelpDeskOn(page)
+            browser.PostBack("GridView1", "__EVENTARGUMENT", "Sort$User Name")
+            Assert.DoesNotContain("secretTarget", browser.Html)
+        Finally
+            File.WriteAllLines(SiteFixture.ActionLog, saved)
+        End Try
     End Sub
 
 End Class

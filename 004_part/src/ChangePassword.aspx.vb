@@ -100,7 +100,7 @@ Partial Class ChangePassword
             If Not obImageButton Is Nothing Then obImageButton.Visible = True
         End If
 
-        If Not String.IsNullOrEmpty(lUser) Then
+        If Not IsPostBack AndAlso Not String.IsNullOrEmpty(lUser) Then
             txtUserName.Text = lUser
         End If
 
@@ -166,6 +166,7 @@ Partial Class ChangePassword
         Else
 
             Dim instance2 As New DomainAccountPolicy
+            Session.Remove("Policy")
             lblPolicy.Text = "Policy: Domain: "
             If Not (instance2.MinPasswordAge.Days = 0 And instance2.MaxPasswordAge.Days = 0 And instance2.MinPasswordLength = 0 And instance2.PasswordHistoryLength = 0) Then
                 If instance2.MinPasswordAge.Days > 0 Then lPasswordPolicy = "Minimum Password Age :" & instance2.MinPasswordAge.Days & "<br />"

@@ -70,10 +70,9 @@ Partial Public Class _Default
             End If
         Catch ex As Exception
             Tracing.WriteLog(ex)
-            'Administrator view everything
-            IsAdministrator = True
-            'Set as no default permission is set within the XML file as default access
-            CanEditSettings = True
+            'No member or no directory answer: no administrator or reset rights
+            IsAdministrator = False
+            CanEditSettings = False
         End Try
         ImageButton2.Enabled = True
         ImageButton3.Enabled = True

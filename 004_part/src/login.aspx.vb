@@ -25,7 +25,7 @@ Partial Public Class Login
             Tracing.WriteLog(ex)
             lblError.Text = "Error: Unable to Load settings, click<a href=settings.aspx> here </a> to configure settings."
             Try
-                My.Computer.FileSystem.WriteAllText(MapPath("~/bin/") & "log.txt", ex.ToString, True)
+                My.Computer.FileSystem.WriteAllText(MapPath("~/App_Data/") & "log.txt", ex.ToString, True)
                 Exit Sub
             Catch exin As Exception
 

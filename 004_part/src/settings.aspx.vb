@@ -74,7 +74,7 @@ Partial Public Class Settings
             End Try
         Catch ex As Exception
             Tracing.WriteLog(ex)
-            If Not IsPostBack Then ReadWebConfig()
+            If Not IsPostBack AndAlso _IsAdmin Then ReadWebConfig()
         End Try
 
 

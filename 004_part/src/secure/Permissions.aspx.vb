@@ -15,8 +15,8 @@ Partial Class secure_Permissions
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             obAdsi.Initialize()
-            ' Only members of Domain Admins get past this check. Everyone else is redirected with
-            ' endResponse False, so the rest of the page lifecycle still runs.
+            ' Only members of Domain Admins get past this check. Everyone else is redirected and the
+            ' request ends there, so no event handler of the page runs.
             If obAdsi.IsUserInGroup(System.Web.Security.Membership.GetUser.UserName, "Domain Admins") = True Then
                 Dim strGroups() As String
                 Dim strOus() As String
@@ -61,9 +61,9 @@ Partial Class secure_Permissions
                 End If
             Else
                 Session("DefaultError") = "Access Denied!"
-                Response.Redirect("~/Default.aspx", False)
+                Response.Redirect("~/Default.aspx", True)
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
             Response.Write("<FONT size=5><FONT color=red>Error:" & ex.Message & "!</FONT>")
         End Try
 
@@ -159,16 +159,20 @@ Partial Class secure_Permissions
         Dim xmlFile As String = Server.MapPath("~/App_Data/domainpolicy.xml")
         Dim impersonation As BraleTo.ADS.Impersonator = Nothing
 
-        ' The file writes run under the configured domain account. Undo switches back afterwards.
+        ' The file writes run under the configured domain account. Undo switches back afterwards,
+        ' also when a write fails.
         impersonation = New BraleTo.ADS.Impersonator(ConfigurationManager.AppSettings("DomainAdmin"), obAdsi.GetDomainName, ConfigurationManager.AppSettings("DomainPassword"))
         impersonation.Impersonate()
-        'Save to xml file
-        dt.WriteXml(xmlFile)
-        xmlFile = Server.MapPath("~/App_Data/domainpolicy.xsd")
-        ' The schema is written next to the data. This lets LoadDataTable find the .xsd file and
-        ' rebuild the same columns.
-        dt.WriteXmlSchema(xmlFile)
-        impersonation.Undo()
+        Try
+            'Save to xml file
+            dt.WriteXml(xmlFile)
+            xmlFile = Server.MapPath("~/App_Data/domainpolicy.xsd")
+            ' The schema is written next to the data. This lets LoadDataTable find the .xsd file and
+            ' rebuild the same columns.
+            dt.WriteXmlSchema(xmlFile)
+        Finally
+            impersonation.Undo()
+        End Try
         'Bind table to GridView
         Me.GridView1.DataSource = dt
         Me.GridView1.DataBind()

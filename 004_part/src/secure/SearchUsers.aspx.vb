@@ -103,7 +103,9 @@ Public Class secure_SearchUsers
                         lblError.Text = "Access Denied"
                     End If
 
-                Catch
+                Catch ex As Exception
+                    Tracing.WriteLog(ex)
+                    lblError.Text = ex.Message
                 End Try
                 btnSearch_Click(Me, New EventArgs)
 
@@ -152,9 +154,9 @@ Public Class secure_SearchUsers
                     End If
                 Catch ex As Exception
                     Try
-                        ' Exceptions are appended to bin/log.txt. If that write fails, the
+                        ' Exceptions are appended to App_Data/log.txt. If that write fails, the
                         ' exception is shown on the page instead.
-                        My.Computer.FileSystem.WriteAllText(MapPath("~/bin/") & "log.txt", ex.ToString, True)
+                        My.Computer.FileSystem.WriteAllText(MapPath("~/App_Data/") & "log.txt", ex.ToString, True)
                     Catch
                         lblError.Text = "Error writing log:<br/>" & ex.ToString
                         lblError.Visible = True
@@ -214,8 +216,13 @@ Public Class secure_SearchUsers
         Dim strErr As String = ""
         dt = New System.Data.DataTable
         If sender Is btnSearch Then lblError.Text = ""
-        ' An empty or non-numeric limit throws FormatException, and nothing here catches it.
-        dt = obAdsi.GetUsersList(txtUserName.Text, txtFirstName.Text, txtLastName.Text, strErr, Int32.Parse(txtLimit.Text + ""))
+        ' An empty or non-numeric limit is refused with a message, and no search is made.
+        Dim intLimit As Integer
+        If Not Int32.TryParse(txtLimit.Text, intLimit) Then
+            lblError.Text = "Limit must be a whole number."
+            Exit Sub
+        End If
+        dt = obAdsi.GetUsersList(txtUserName.Text, txtFirstName.Text, txtLastName.Text, strErr, intLimit)
         If strErr.Length > 0 Then
             lblError.Text = strErr
         ElseIf sender Is btnSearch Then
@@ -229,6 +236,8 @@ Public Class secure_SearchUsers
 
             GridView1.Enabled = True
         End If
+        ' The sort chosen last stays in force for new results, as it does for paging.
+        If ViewState("SortExpression") IsNot Nothing Then dt.DefaultView.Sort = ViewState("SortExpression") & " " & ViewState("SortDirection")
         GridView1.DataSource = dt.DefaultView
         GridView1.DataBind()
         ViewState("mydata") = dt
@@ -311,7 +320,9 @@ Public Class secure_SearchUsers
 
     Protected Sub GridView1_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GridView1.PageIndexChanging
         GridView1.PageIndex = e.NewPageIndex
-        ' dt holds the cached results from ViewState, so paging does not repeat the search.
+        ' dt holds the cached results from ViewState, so paging does not repeat the search. View
+        ' state keeps no sort, so the one chosen last is applied again.
+        If ViewState("SortExpression") IsNot Nothing Then dt.DefaultView.Sort = ViewState("SortExpression") & " " & ViewState("SortDirection")
         GridView1.DataSource = dt.DefaultView
         GridView1.DataBind()
         disablerows()

@@ -36,16 +36,18 @@ Public Class secure_ViewLog
         Dim strArr() As String
         Dim contents As String
         Dim dr As DataRow
-        Do While Not myFileReader.EndOfStream()
-            contents = myFileReader.ReadLine()
-            strArr = contents.Split(","c)
-            dr = vdt.NewRow()
-            dr.ItemArray = strArr
-            vdt.Rows.Add(dr)
-            dr = vdt.NewRow()
-        Loop
-
-        myFileReader.Close()
+        Try
+            Do While Not myFileReader.EndOfStream()
+                contents = myFileReader.ReadLine()
+                strArr = contents.Split(","c)
+                dr = vdt.NewRow()
+                dr.ItemArray = strArr
+                vdt.Rows.Add(dr)
+                dr = vdt.NewRow()
+            Loop
+        Finally
+            myFileReader.Close()
+        End Try
         myFileReader.Dispose()
 
         myFileReader = Nothing
@@ -67,12 +69,12 @@ Public Class secure_ViewLog
                 GridView1.DataBind()
             Else
                 Session("DefaultError") = "Access Denied!"
-                ' Passing False avoids the ThreadAbortException, which the Catch below would
-                ' otherwise turn into a login redirect.
-                Response.Redirect("~/Default.aspx", False)
+                ' The request ends here, so no sort or paging handler binds the log. The Catch
+                ' below lets the ThreadAbortException of the ended request pass.
+                Response.Redirect("~/Default.aspx", True)
 
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
             FormsAuthentication.RedirectToLoginPage()
         End Try
     End Sub
@@ -86,7 +88,10 @@ Public Class secure_ViewLog
 
     Protected Sub GridView1_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GridView1.PageIndexChanging
         GridView1.PageIndex = e.NewPageIndex
-        GridView1.DataSource = GetDataTable()
+        Dim dt As DataTable = GetDataTable()
+        ' The sort chosen last, kept in ViewState, applies to every page.
+        If ViewState("SortExpression") IsNot Nothing Then dt.DefaultView.Sort = ViewState("SortExpression") & " " & ViewState("SortDirection")
+        GridView1.DataSource = dt
         GridView1.DataBind()
     End Sub
 

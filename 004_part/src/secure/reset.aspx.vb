@@ -112,8 +112,8 @@ Partial Class secure_Reset
 
     '==========================================================================
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-        ' Any failure in this block is ignored, leaving the controls as they were before the
-        ' failing step.
+        ' A failure in this block is traced and shown in the status label; the controls stay as
+        ' they were before the failing step.
         Try
             ' Must run before any other obAdsi call below.
             obAdsi.Initialize()
@@ -122,10 +122,9 @@ Partial Class secure_Reset
             Userlocked = CBool(Session("IsLocked"))
             SelectedUser = CType(Session("SelectedUser"), String)
             UserEnabled = CBool(Session("IsEnabled"))
-            ' Passing False keeps the request running, so the rest of this method still executes.
-            ' With no selected user, SelectedUser.Length below throws and the empty Catch skips
-            ' the remaining setup.
-            If String.IsNullOrEmpty(SelectedUser) Then Response.Redirect("SearchUsers.aspx", False)
+            ' With no selected user the request ends here, so no button handler runs against an
+            ' empty account.
+            If String.IsNullOrEmpty(SelectedUser) Then Response.Redirect("SearchUsers.aspx", True)
             Page.Title = "Modify User " & SelectedUser
             lblUser.Text = "Modify User " & SelectedUser
 
@@ -170,6 +169,7 @@ Partial Class secure_Reset
             Dim userPolicy As String
             Dim de As System.DirectoryServices.DirectoryEntry = obAdsi.GetUser(SelectedUser, UserPath)
             If (de IsNot Nothing) Then policy = obAdsi.GetPSO(de)
+            If (de IsNot Nothing) Then de.Dispose()
             userPolicy = ""
             If policy IsNot Nothing Then
                 ' Kept for btnRandom on later postbacks.
@@ -188,6 +188,7 @@ Partial Class secure_Reset
 
                 'get domain policy
                 Dim domainpolicy As New DomainAccountPolicy()
+                Session.Remove("Policy")
                 Me.lblPolicy.Text = "Policy: Domain: "
                 If Not (domainpolicy.MinPasswordAge.Days = 0 And domainpolicy.MaxPasswordAge.Days = 0 _
                    And domainpolicy.MinPasswordLength = 0 And domainpolicy.PasswordHistoryLength = 0) Then
@@ -203,7 +204,10 @@ Partial Class secure_Reset
                 lblPasswordReq.Text = "Password Requirements:"
                 lblPasswordReq1.Text = userPolicy
             End If
-        Catch
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
+            Tracing.WriteLog(ex)
+            lblStatus.ForeColor = Color.Red
+            lblStatus.Text = ex.Message
         End Try
 
         ' TextMode is kept in view state, so setting it on the first request is enough.
@@ -230,6 +234,7 @@ Partial Class secure_Reset
 
         Dim strError As String = ""
         If obAdsi.UnlockAccount(Membership.GetUser().UserName, SelectedUser, strError) Then
+            Session("IsLocked") = False
             lblStatus.ForeColor = Color.Green
             lblStatus.Text = "Unlock Successfull!"
         Else
@@ -254,6 +259,7 @@ Partial Class secure_Reset
 
         Dim strError As String = ""
         If obAdsi.EnableAccount(Membership.GetUser().UserName, SelectedUser, strError) Then
+            Session("IsEnabled") = True
             lblStatus.ForeColor = Color.Green
             lblStatus.Text = "Enable Successfull!"
         Else
