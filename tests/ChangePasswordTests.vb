@@ -25,6 +25,14 @@ Public Class ChangePasswordTests
     End Sub
 
     <Fact>
+    Public Sub PolicyThatNeverExpiresIsShown()
+        Dim never As String = Long.MinValue.ToString()
+        IO.File.WriteAllText(SiteFixture.DirectoryCopy, IO.File.ReadAllText(SiteFixture.DirectoryCopy).Replace("Age: -25920000000000", "Age: " & never).Replace("maxPwdAge: -36288000000000", "maxPwdAge: " & never))
+        Assert.Contains("Maximum Password Age :" & TimeSpan.MaxValue.Days, ForUser("helpdesk").Text("lblPasswordReq1"))
+        Assert.Contains("Maximum Password Age :" & TimeSpan.MaxValue.Days, ForUser("alice").Text("lblPasswordReq1"))
+    End Sub
+
+    <Fact>
     Public Sub RandomPasswordChangesPassword()
         Dim browser As Browser = ForUser("frank")
         browser.Submit("btnRandom")

@@ -69,6 +69,16 @@ Public Class ResetTests
     End Sub
 
     <Fact>
+    Public Sub UnlockAndEnableOfVanishedUserFail()
+        Dim browser As Browser = Modify("gina")
+        IO.File.WriteAllText(SiteFixture.DirectoryCopy, IO.File.ReadAllText(SiteFixture.DirectoryCopy).Replace("sAMAccountName: gina", "sAMAccountName: gina2"))
+        browser.Submit("btnUnlock")
+        Assert.StartsWith("Unlock Unsuccessfull! (", browser.Text("lblStatus"))
+        browser.Submit("btnEnable")
+        Assert.StartsWith("Enable Unsuccessfull! (", browser.Text("lblStatus"))
+    End Sub
+
+    <Fact>
     Public Sub WithoutSelectedUserGoesBackToSearch()
         Dim browser As Browser = HelpDesk()
         browser.Open("secure/reset.aspx")

@@ -55,8 +55,11 @@ Public Class ADSIUtil
         Dim oImpersonator As Impersonator = Nothing
         oImpersonator = New Impersonator(ConfigurationManager.AppSettings("DomainAdmin"), ConfigurationManager.ConnectionStrings("ADConnectionString").ConnectionString, ConfigurationManager.AppSettings("DomainPassword"))
         oImpersonator.Impersonate()
-
-        Return System.Configuration.ConfigurationManager.ConnectionStrings("ADConnectionString").ConnectionString
+        Try
+            Return System.Configuration.ConfigurationManager.ConnectionStrings("ADConnectionString").ConnectionString
+        Finally
+            oImpersonator.Undo()
+        End Try
 
     End Function
 
@@ -148,7 +151,7 @@ Public Class ADSIUtil
             Return sCol.ToArray(GetType(String))
 
         Catch ex As Exception
-            Debug.Print(ex.InnerException.Message)
+            Debug.Print(If(ex.InnerException, ex).Message)
             Tracing.WriteLog(ex)
             Return sCol.ToArray(GetType(String))
         End Try
@@ -227,7 +230,7 @@ Public Class ADSIUtil
             Return sCol.ToArray(GetType(String))
 
         Catch ex As Exception
-            Debug.Print(ex.InnerException.Message)
+            Debug.Print(If(ex.InnerException, ex).Message)
             Tracing.WriteLog(ex)
             Return sCol.ToArray(GetType(String))
         End Try
@@ -255,7 +258,7 @@ Public Class ADSIUtil
             Return sCol.ToArray(GetType(String))
 
         Catch ex As Exception
-            Debug.Print(ex.InnerException.Message)
+            Debug.Print(If(ex.InnerException, ex).Message)
             Tracing.WriteLog(ex)
             Return sCol.ToArray(GetType(String))
         End Try
@@ -289,7 +292,7 @@ Public Class ADSIUtil
         Catch ex As Exception
             ' err is appended to, not replaced, so the caller can gather messages across several
             ' calls.
-            err &= ex.InnerException.Message & vbNewLine
+            err &= If(ex.InnerException, ex).Message & vbNewLine
             Tracing.WriteLog(ex)
             Return False
         End Try
@@ -316,7 +319,7 @@ Public Class ADSIUtil
                 Return Nothing
             End If
         Catch ex As Exception
-            err = ex.InnerException.Message
+            err = If(ex.InnerException, ex).Message
             Tracing.WriteLog(ex)
             Return Nothing
         End Try
@@ -344,7 +347,7 @@ Public Class ADSIUtil
             Return True
 
         Catch ex As Exception
-            err &= ex.InnerException.Message & vbNewLine
+            err &= If(ex.InnerException, ex).Message & vbNewLine
             Tracing.WriteLog(ex)
             Return False
         End Try
@@ -380,7 +383,7 @@ Public Class ADSIUtil
         Catch ex As Exception
             Tracing.WriteLog(ex)
             Try
-                err &= ex.InnerException.Message & vbNewLine
+                err &= If(ex.InnerException, ex).Message & vbNewLine
                 ' Only these error codes add the policy explanation. Any other message goes to the
                 ' trimming branch below.
                 If err.IndexOf("0x80072035") > 0 Or err.IndexOf("0x800708C5") > 0 Or err.IndexOf("0x80070005") > 0 Then
@@ -410,7 +413,7 @@ Public Class ADSIUtil
                     Else
 
                         Dim daPolicy As New DomainAccountPolicy
-                        If daPolicy.PasswordProperties = PasswordProperties.DOMAIN_PASSWORD_COMPLEX Then
+                        If daPolicy.PasswordComplexity Then
                             err &= "<BR/>Passwords must meet the following minimum requirements:<br/>" & _
                            "1. Not contain all or part of the user's account name.<br/>" & _
                            "2. Be at least " & daPolicy.MinPasswordLength & " characters in length.<br/>" & _
@@ -434,7 +437,7 @@ Public Class ADSIUtil
             Catch ex2 As Exception
                 ' A failure while building the explanation replaces the whole accumulated message.
                 err = ex2.Message
-                Tracing.WriteLog(ex)
+                Tracing.WriteLog(ex2)
             End Try
             Return False
         End Try
@@ -519,6 +522,7 @@ Public Class ADSIUtil
 
             oUsers.Rows.Add(AUser)
         Next
+        usersColl.Dispose()
         searcher.Dispose()
 
         Return oUsers
@@ -652,7 +656,7 @@ Public Class ADSIUtil
     ''' For example, "a*(b" becomes "a\2a\28b", or "a*\28b" with keepWildcards. Nothing becomes an
     ''' empty string.
     ''' </summary>
-    Private Shared Function EscapeLdapValue(ByVal value As String, Optional ByVal keepWildcards As Boolean = False) As String
+    Friend Shared Function EscapeLdapValue(ByVal value As String, Optional ByVal keepWildcards As Boolean = False) As String
         If value Is Nothing Then
             Return String.Empty
         End If

@@ -27,8 +27,10 @@ Public Class DomainAccountPolicy
         Return 0
     End Function
 
-    ' The directory keeps these intervals as negative counts of 100-nanosecond units.
+    ' The directory keeps these intervals as negative counts of 100-nanosecond units; the most
+    ' negative one stands for "never".
     Private Function GetInterval(ByVal propertyName As String) As TimeSpan
+        If GetValue(propertyName) = Long.MinValue Then Return TimeSpan.MaxValue
         Return TimeSpan.FromTicks(Math.Abs(GetValue(propertyName)))
     End Function
 

@@ -10,10 +10,12 @@ Public Class PasswordSecurityPolicy
     ''' <summary>
     ''' Active Directory stores these policy intervals as negative counts of 100-nanosecond units,
     ''' which is the same unit as TimeSpan ticks. For example, "-18000000000" becomes 18000000000
-    ''' ticks, or 30 minutes. Long.Parse throws on text that is not a whole number.
+    ''' ticks, or 30 minutes. The most negative value, which stands for "never", becomes
+    ''' Long.MaxValue, the ticks of TimeSpan.MaxValue. Long.Parse throws on text that is not a whole number.
     ''' </summary>
     Private Shared Function GetAbsValue(ByVal longInt As String) As Long
         Dim long1 As Long = Long.Parse(longInt)
+        If long1 = Long.MinValue Then Return Long.MaxValue
         Return Math.Abs(long1)
     End Function
 
@@ -31,14 +33,17 @@ Public Class PasswordSecurityPolicy
         ' msDS-ResultantPSO is a constructed attribute, so the directory returns it only when it
         ' is requested by name.
         ds.PropertiesToLoad.AddRange(New String() {"msds-ResultantPSO"})
-        Dim sr As SearchResult = ds.FindOne()
         Dim pso As String = ""
-        ' Lookups on the result ignore case, so this spelling still matches the loaded attribute.
-        If sr.Properties.Contains("msds-ResultantPSO") Then
-            pso = CStr(sr.Properties("msds-ResultantPSO")(0))
-        End If
-        ds.Dispose()
-        de.Dispose()
+        Try
+            Dim sr As SearchResult = ds.FindOne()
+            ' Lookups on the result ignore case, so this spelling still matches the loaded attribute.
+            If sr.Properties.Contains("msds-ResultantPSO") Then
+                pso = CStr(sr.Properties("msds-ResultantPSO")(0))
+            End If
+        Finally
+            ds.Dispose()
+            de.Dispose()
+        End Try
         Return pso
     End Function
 
@@ -63,7 +68,7 @@ Public Class PasswordSecurityPolicy
         ' error is the one raised.
         If DomainRoot IsNot Nothing AndAlso Not String.IsNullOrEmpty(PasswordSecurityObjectDistinguishedName) Then
 
-            Dim searchFilter As String = String.Format("(distinguishedName={0})", PasswordSecurityObjectDistinguishedName)
+            Dim searchFilter As String = String.Format("(distinguishedName={0})", ADSIUtil.EscapeLdapValue(PasswordSecurityObjectDistinguishedName))
             ' With no scope given, the search covers DomainRoot and everything below it, so the
             ' object must lie under that root.
             Dim psoSearch As DirectorySearcher = New DirectorySearcher(DomainRoot, _
