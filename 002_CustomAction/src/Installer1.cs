@@ -135,8 +135,10 @@ namespace CustomAction {
             }
             catch (Exception ex) {
                 // When base.Commit fails, the committed steps are run directly, so pool creation
-                // and vdir assignment may run again and meet a pool that already exists.
+                // and vdir assignment may run again and meet a pool that already exists. The
+                // failure is then passed on to the caller.
                 OnCommitted(savedState);
+                throw;
             }
         }
 
@@ -170,6 +172,7 @@ namespace CustomAction {
                                                  TimeSpan idleTimeout,
                                                  long periodicRestartPrivateMemory,
                                                  TimeSpan periodicRestartTime) {
+            Microsoft.Web.Administration.ServerManager iisManager = null;
             try {
                 // Credentials are checked only for SpecificUser; for other identity types an empty
                 // pool name goes through to ApplicationPools.Add.
@@ -186,7 +189,7 @@ namespace CustomAction {
 
                 // Nothing reaches IIS until CommitChanges, so an exception before that point
                 // leaves the server unchanged and only returns false.
-                Microsoft.Web.Administration.ServerManager iisManager = new Microsoft.Web.Administration.ServerManager();
+                iisManager = new Microsoft.Web.Administration.ServerManager();
                 Microsoft.Web.Administration.ApplicationPool newAppPool = iisManager.ApplicationPools.Add(applicationPoolName);
                 //Configure a few properties on the application pool
                 if (identityType == Microsoft.Web.Administration.ProcessModelIdentityType.SpecificUser) {
@@ -225,6 +228,11 @@ namespace CustomAction {
             }
             catch (Exception ex) {
                 return false;
+            }
+            finally {
+                if (iisManager != null) {
+                    iisManager.Dispose();
+                }
             }
             return true;
         }
@@ -295,8 +303,10 @@ namespace CustomAction {
             try {
                 // ServerComment holds the site description, which is the site name that
                 // OpenWebConfiguration expects.
-                return (String.Format("{0}", new System.DirectoryServices.DirectoryEntry(
-                       String.Format("IIS://{0}{1}", WebSite, targetsite.Replace("/LM", ""))).Properties["ServerComment"].Value));
+                using (System.DirectoryServices.DirectoryEntry site = new System.DirectoryServices.DirectoryEntry(
+                       String.Format("IIS://{0}{1}", WebSite, targetsite.Replace("/LM", "")))) {
+                    return (String.Format("{0}", site.Properties["ServerComment"].Value));
+                }
             }
             catch (Exception ex) {
                 return "";
@@ -311,9 +321,9 @@ namespace CustomAction {
         /// <param name="appPool">The application pool to assign</param>
         /// <param name="targetsite">The target site to use</param>
         private void assignApplicationPool(string WebSite, string Vdir, string appPool, string targetsite) {
-
+            System.DirectoryServices.DirectoryEntry vDir = null;
             try {
-                System.DirectoryServices.DirectoryEntry vDir = this[WebSite, Vdir, targetsite];
+                vDir = this[WebSite, Vdir, targetsite];
                 // Reads AppPoolId[0] before assigning; a vdir with no AppPoolId value throws here
                 // and is rethrown to OnCommitted.
                 string strResult = "Changing app pool for " + Vdir + " from " + vDir.Properties["AppPoolId"][0] + " to ";
@@ -326,7 +336,11 @@ namespace CustomAction {
             catch (Exception ex) {
                 throw ex;
             }
-
+            finally {
+                if (vDir != null) {
+                    vDir.Dispose();
+                }
+            }
         }
 
         /// <summary>

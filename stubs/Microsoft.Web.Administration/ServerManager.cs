@@ -9,8 +9,13 @@ namespace Microsoft.Web.Administration {
     public enum ProcessModelIdentityType { LocalSystem = 0, LocalService = 1, NetworkService = 2, SpecificUser = 3, ApplicationPoolIdentity = 4 }
     public enum ManagedPipelineMode { Integrated = 0, Classic = 1 }
 
-    public class ServerManager {
+    public class ServerManager : IDisposable {
         public ApplicationPoolCollection ApplicationPools { get; } = new ApplicationPoolCollection();
+
+        /// <summary>Holds nothing between calls; pools not committed are dropped.</summary>
+        public void Dispose() {
+            ApplicationPools.Added.Clear();
+        }
 
         /// <summary>Writes the added pools; a pool whose name is taken fails as IIS does.</summary>
         public void CommitChanges() {
