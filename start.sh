@@ -4,7 +4,7 @@
 #   ./start.sh stop    stop both servers
 set -e
 top=$(cd "$(dirname "$0")" && pwd)
-site="$top/004_part/src"
+site="$top/App"
 run="${SECURITY_RUN:-$top/.run}"
 port="${SECURITY_PORT:-8080}"
 mkdir -p "$run"

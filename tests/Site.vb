@@ -11,7 +11,7 @@ Public Class SiteFixture
     Public Shared ReadOnly BaseUri As New Uri("http://127.0.0.1:" & Port & "/")
     Public Shared ReadOnly Root As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(SiteFixture).Assembly.Location), "..", ".."))
     Public Shared ReadOnly RunFolder As String = Path.Combine(Root, ".run", "tests")
-    Public Shared ReadOnly SiteFolder As String = Path.Combine(Root, "004_part", "src")
+    Public Shared ReadOnly SiteFolder As String = Path.Combine(Root, "App")
 
     Public Sub New()
         If Directory.Exists(RunFolder) Then Directory.Delete(RunFolder, True)
