@@ -52,8 +52,7 @@ Public Class ADSIUtil
 
     Public Function GetDomainName() As String
 
-        Dim oImpersonator As Impersonator = Nothing
-        oImpersonator = New Impersonator(ConfigurationManager.AppSettings("DomainAdmin"), ConfigurationManager.ConnectionStrings("ADConnectionString").ConnectionString, ConfigurationManager.AppSettings("DomainPassword"))
+        Dim oImpersonator As New Impersonator(ConfigurationManager.AppSettings("DomainAdmin"), ConfigurationManager.ConnectionStrings("ADConnectionString").ConnectionString, ConfigurationManager.AppSettings("DomainPassword"))
         oImpersonator.Impersonate()
         Try
             Return System.Configuration.ConfigurationManager.ConnectionStrings("ADConnectionString").ConnectionString
@@ -140,8 +139,7 @@ Public Class ADSIUtil
             Dim ousColl As SearchResultCollection = searcher.FindAll()
 
             For Each OU As SearchResult In ousColl
-                Dim de As New DirectoryEntry
-                de = OU.GetDirectoryEntry
+                Dim de As DirectoryEntry = OU.GetDirectoryEntry
 
                 sCol.Add(de.Properties("OU").Value)
             Next
@@ -222,7 +220,6 @@ Public Class ADSIUtil
             Dim groupColl As SearchResultCollection = searcher.FindAll()
             Dim de As DirectoryEntry
             For Each group As SearchResult In groupColl
-                de = New DirectoryEntry
                 de = group.GetDirectoryEntry
                 sCol.Add(de.Properties("CN").Value)
             Next
@@ -250,7 +247,6 @@ Public Class ADSIUtil
             Dim de As DirectoryEntry
 
             For Each result As SearchResult In resultsColl
-                de = New DirectoryEntry
                 de = result.GetDirectoryEntry
                 sCol.Add(de.Properties("sAMAccountName").Value)
             Next
@@ -272,9 +268,7 @@ Public Class ADSIUtil
 
             Dim oSearchResult As SearchResult = searcher.FindOne
 
-            Dim de As New DirectoryEntry
-
-            de = oSearchResult.GetDirectoryEntry
+            Dim de As DirectoryEntry = oSearchResult.GetDirectoryEntry
 
             Dim accountFlag As Integer = de.Properties("userAccountControl").Value
 
@@ -333,9 +327,7 @@ Public Class ADSIUtil
 
             Dim oSearchResult As SearchResult = searcher.FindOne
 
-            Dim de As New DirectoryEntry
-
-            de = oSearchResult.GetDirectoryEntry
+            Dim de As DirectoryEntry = oSearchResult.GetDirectoryEntry
 
             ' This clears the lockout through the ADSI IsAccountLocked property. It takes effect
             ' only at CommitChanges.
@@ -447,9 +439,7 @@ Public Class ADSIUtil
     Public Function GetUsersList(ByVal UserName As String, ByVal FirstName As String, ByVal LastName As String, ByRef err As String, Optional ByVal limit As Integer = 0) As DataTable
         err = ""
 
-        Dim sCol As New ArrayList
         Dim oUsers As New dsUser.UsersDataTable
-        Dim sFilter As String = ""
         Dim sAttributes As String = ""
 
         ' An empty user name becomes a wildcard, so only the first and last name terms narrow the
@@ -502,8 +492,7 @@ Public Class ADSIUtil
         End Try
 
         For Each user In usersColl
-            Dim de As New DirectoryEntry
-            de = user.GetDirectoryEntry
+            Dim de As DirectoryEntry = user.GetDirectoryEntry
 
             Dim AUser As dsUser.UsersRow
             AUser = oUsers.NewUsersRow
@@ -517,8 +506,8 @@ Public Class ADSIUtil
             AUser.Enable_Status = IsAccountActive(de.Properties("userAccountControl").Value)
             AUser.Password_Expired = IsPasswordExpired(de.Properties("userAccountControl").Value)
             ' accountExpires may be absent, and IsAccountExpired treats Nothing as not expired.
-            Dim AccountExirationDate = de.Properties("accountExpires").Value
-            AUser.Expired_Status = IsAccountExpired(AccountExirationDate)
+            Dim AccountExpirationDate = de.Properties("accountExpires").Value
+            AUser.Expired_Status = IsAccountExpired(AccountExpirationDate)
 
             oUsers.Rows.Add(AUser)
         Next
@@ -529,8 +518,8 @@ Public Class ADSIUtil
 
     End Function
 
-    Public Function IsAccountExpired(ByVal AccountExirationDate As Object) As Boolean
-        If AccountExirationDate Is Nothing Then
+    Public Function IsAccountExpired(ByVal AccountExpirationDate As Object) As Boolean
+        If AccountExpirationDate Is Nothing Then
             Return False
         End If
 
@@ -540,8 +529,8 @@ Public Class ADSIUtil
             ' DateTime throws, and the catch returns False.
             Dim datum As New DateTime(1601, 1, 1)
 
-            Dim ExpDate As DateTime = datum + New TimeSpan(LongFromLargeInteger(AccountExirationDate))
-            If ExpDate = New DateTime(1601, 1, 1) Then
+            Dim ExpDate As DateTime = datum + New TimeSpan(LongFromLargeInteger(AccountExpirationDate))
+            If ExpDate = datum Then
                 Return False
             ElseIf ExpDate < Now Then
                 Return True

@@ -13,10 +13,10 @@ Public Class PasswordSecurityPolicy
     ''' ticks, or 30 minutes. The most negative value, which stands for "never", becomes
     ''' Long.MaxValue, the ticks of TimeSpan.MaxValue. Long.Parse throws on text that is not a whole number.
     ''' </summary>
-    Private Shared Function GetAbsValue(ByVal longInt As String) As Long
-        Dim long1 As Long = Long.Parse(longInt)
-        If long1 = Long.MinValue Then Return Long.MaxValue
-        Return Math.Abs(long1)
+    Private Shared Function GetAbsValue(ByVal intervalText As String) As Long
+        Dim interval As Long = Long.Parse(intervalText)
+        If interval = Long.MinValue Then Return Long.MaxValue
+        Return Math.Abs(interval)
     End Function
 
     ''' <summary>
