@@ -75,12 +75,12 @@ namespace CustomAction {
                 TimeSpan periodicRestartTime = new TimeSpan(0, 1740, 0);
                 // Returns false instead of throwing, so a failure here is reported only through
                 // this flag and the COM fallback below is the only second attempt.
-                bool errBool = CreateApplicationPool(appPoolName, identityType,
+                bool poolCreated = CreateApplicationPool(appPoolName, identityType,
                                         applicationPoolIdentity, password, managedRuntimeVersion, autoStart, enable32BitAppOnWin64,
                                         managedPipelineMode, queueLength, idleTimeout, periodicRestartPrivateMemory, periodicRestartTime);
                 // Fallback through the IIS metabase; any failure in it is swallowed, so
                 // installation goes on to the vdir step even when no pool was created.
-                if (!errBool) {
+                if (!poolCreated) {
                     try {
                         // The fallback always uses LocalSystem and auto start, and passing true
                         // leaves periodic recycling untouched.
@@ -115,7 +115,7 @@ namespace CustomAction {
             try {
                 // An empty site name comes back when the metabase lookup fails, and that empty
                 // value is passed straight on to the web.config update.
-                string siteName = get_IISSiteName(strServer, Context.Parameters["TARGETSITE"].ToString());
+                string siteName = GetIISSiteName(strServer, Context.Parameters["TARGETSITE"].ToString());
                 UpdateWebConfig(Context.Parameters["TARGETVDIR"].ToString(), siteName);
             }
             catch (Exception ex) { }
@@ -299,7 +299,7 @@ namespace CustomAction {
             }
         }
 
-        private string get_IISSiteName(string WebSite, string targetsite) {
+        private string GetIISSiteName(string WebSite, string targetsite) {
             try {
                 // ServerComment holds the site description, which is the site name that
                 // OpenWebConfiguration expects.
@@ -365,7 +365,7 @@ namespace CustomAction {
                 catch (Exception ex) { }
                 // The comparison is ordinal and case-sensitive, so a value that differs only in
                 // case is still rewritten.
-                if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(result, appSettingList[appSettingListID + 1], false) != 0) {
+                if (result != appSettingList[appSettingListID + 1]) {
                     try {
                         // The old key is removed before Add, because Add on an existing key would
                         // merge the values instead of replacing them.
