@@ -165,15 +165,15 @@ Partial Class ChangePassword
             End If
         Else
 
-            Dim instance2 As New DomainAccountPolicy
+            Dim domainPolicy As New DomainAccountPolicy
             Session.Remove("Policy")
             lblPolicy.Text = "Policy: Domain: "
-            If Not (instance2.MinPasswordAge.Days = 0 And instance2.MaxPasswordAge.Days = 0 And instance2.MinPasswordLength = 0 And instance2.PasswordHistoryLength = 0) Then
-                If instance2.MinPasswordAge.Days > 0 Then lPasswordPolicy = "Minimum Password Age :" & instance2.MinPasswordAge.Days & "<br />"
-                If instance2.MaxPasswordAge.Days > 0 Then lPasswordPolicy = lPasswordPolicy & "Maximum Password Age :" & instance2.MaxPasswordAge.Days & "<br />"
-                If instance2.MinPasswordLength > 0 Then lPasswordPolicy = lPasswordPolicy & "Minimum Password Length :" & instance2.MinPasswordLength & "<br />"
-                If instance2.PasswordHistoryLength > 0 Then lPasswordPolicy = lPasswordPolicy & "Minimum History Length :" & instance2.PasswordHistoryLength & "<br />"
-                If instance2.PasswordComplexity Then lPasswordPolicy = lPasswordPolicy & "Password Complexity :" & IIf(instance2.PasswordComplexity, "Yes", "No") & "<br />"
+            If Not (domainPolicy.MinPasswordAge.Days = 0 And domainPolicy.MaxPasswordAge.Days = 0 And domainPolicy.MinPasswordLength = 0 And domainPolicy.PasswordHistoryLength = 0) Then
+                If domainPolicy.MinPasswordAge.Days > 0 Then lPasswordPolicy = "Minimum Password Age :" & domainPolicy.MinPasswordAge.Days & "<br />"
+                If domainPolicy.MaxPasswordAge.Days > 0 Then lPasswordPolicy = lPasswordPolicy & "Maximum Password Age :" & domainPolicy.MaxPasswordAge.Days & "<br />"
+                If domainPolicy.MinPasswordLength > 0 Then lPasswordPolicy = lPasswordPolicy & "Minimum Password Length :" & domainPolicy.MinPasswordLength & "<br />"
+                If domainPolicy.PasswordHistoryLength > 0 Then lPasswordPolicy = lPasswordPolicy & "Minimum History Length :" & domainPolicy.PasswordHistoryLength & "<br />"
+                If domainPolicy.PasswordComplexity Then lPasswordPolicy = lPasswordPolicy & "Password Complexity :" & IIf(domainPolicy.PasswordComplexity, "Yes", "No") & "<br />"
             End If
         End If
 
@@ -189,7 +189,7 @@ Partial Class ChangePassword
       ByVal sender As Object, _
       ByVal e As System.EventArgs) _
       Handles btnRandom.Click
-        Dim lPwMinLength As Integer
+        Dim lPwMinUpper As Integer
         Dim lPwMinLower As Integer
         Dim Pass1 As String
         Dim Pass2 As String
@@ -202,18 +202,18 @@ Partial Class ChangePassword
             ' CInt rounds halves to even, so the total length 2*half+1 is never below the minimum.
             ' Minimum 7 gives 4+4+1=9, minimum 9 gives 4+4+1=9, and minimum 0 gives a single
             ' digit.
-            lPwMinLength = CInt(PolicySet.MinimumPasswordLength / 2)
+            lPwMinUpper = CInt(PolicySet.MinimumPasswordLength / 2)
             lPwMinLower = CInt(PolicySet.MinimumPasswordLength / 2)
         Else
             Dim PolicySet As New DomainAccountPolicy
 
-            lPwMinLength = CInt(PolicySet.MinPasswordLength / 2)
+            lPwMinUpper = CInt(PolicySet.MinPasswordLength / 2)
             lPwMinLower = CInt(PolicySet.MinPasswordLength / 2)
         End If
 
-        Pass1 = GeneratePassword("ABCDEFGHJKLMNPQRSTUVWXYZ", CStr(lPwMinLength))
-        Pass2 = GeneratePassword("abcdefghijkmnpqrstuvwxyz", CStr(lPwMinLower))
-        Pass3 = GeneratePassword("123456789", CStr(1))
+        Pass1 = GeneratePassword("ABCDEFGHJKLMNPQRSTUVWXYZ", lPwMinUpper)
+        Pass2 = GeneratePassword("abcdefghijkmnpqrstuvwxyz", lPwMinLower)
+        Pass3 = GeneratePassword("123456789", 1)
 
         txtNewPassword.Text = Pass1 + Pass2 + Pass3
         txtcnfPassword.Text = Pass1 + Pass2 + Pass3
@@ -228,7 +228,7 @@ Partial Class ChangePassword
 
     'Generate Random Password
     Function GeneratePassword(ByVal strCharacters As String, _
-      ByVal intLength As String) As String
+      ByVal intLength As Integer) As String
         Dim strPassword As String
         Dim intCounter As Integer
         Dim intNumber As Integer
@@ -237,7 +237,7 @@ Partial Class ChangePassword
         strPassword = ""
         ' A loop count of zero or less skips the loop and returns an empty string.
         Using rng As RandomNumberGenerator = RandomNumberGenerator.Create()
-            For intCounter = 1 To CInt(intLength)
+            For intCounter = 1 To intLength
                 If Len(strCharacters) > 0 Then
                     rng.GetBytes(bytRandom)
                     ' Four random bytes are reduced modulo the set size, and 1 is added because

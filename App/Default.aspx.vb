@@ -57,28 +57,28 @@ Partial Public Class _Default
         Dim adsii As New BraleTo.ADS.ADSIUtil()
         adsii.Initialize()
         Dim IsAdministrator As Boolean
-        Dim CanEditSettings As Boolean
+        Dim CanResetAccounts As Boolean
         Try
             If System.Web.Security.Membership.GetUser.UserName = "" Then
                 'Administrator view everything
                 IsAdministrator = True
                 'Set as no default permission is set within the XML file as default access
-                CanEditSettings = True
+                CanResetAccounts = True
             Else
-                CanEditSettings = CheckPermission(System.Web.Security.Membership.GetUser.UserName)
+                CanResetAccounts = CheckPermission(System.Web.Security.Membership.GetUser.UserName)
                 IsAdministrator = adsii.IsUserInGroup(System.Web.Security.Membership.GetUser.UserName, "Domain Admins")
             End If
         Catch ex As Exception
             Tracing.WriteLog(ex)
             'No member or no directory answer: no administrator or reset rights
             IsAdministrator = False
-            CanEditSettings = False
+            CanResetAccounts = False
         End Try
         ImageButton2.Enabled = True
         ImageButton3.Enabled = True
         ImageButton4.Enabled = IsAdministrator
         ImageButton5.Enabled = IsAdministrator
-        ImageButton6.Enabled = CanEditSettings
+        ImageButton6.Enabled = CanResetAccounts
         ImageButton7.Enabled = IsAdministrator
     End Sub
 

@@ -95,10 +95,10 @@ Partial Public Class Settings
             ' read settings
 
             ' Read the settings
-            txtAdmin.Text = DirectCast(appSettings.Settings("DomainAdmin"), KeyValueConfigurationElement).Value
-            txtPassword.Attributes("value") = DirectCast(appSettings.Settings("DomainPassword"), KeyValueConfigurationElement).Value
+            txtAdmin.Text = appSettings.Settings("DomainAdmin").Value
+            txtPassword.Attributes("value") = appSettings.Settings("DomainPassword").Value
             txtDomain.Text = connectionStrings.ConnectionStrings("ADConnectionString").ConnectionString
-            Dim selectedvalue As String = DirectCast(appSettings.Settings("MaskPassword"), KeyValueConfigurationElement).Value
+            Dim selectedvalue As String = appSettings.Settings("MaskPassword").Value
             If selectedvalue = "no" Then
                 Me.RadioButtonList1.Items(1).Selected = True
 
@@ -106,7 +106,7 @@ Partial Public Class Settings
                 Me.RadioButtonList1.Items(0).Selected = True
             End If
             Me.txtSerialNo.Text = DirectCast(appSettings.Settings("SerialNumber"), KeyValueConfigurationElement).Value
-            Me.txtTimeout.Text = DirectCast(appSettings.Settings("SessionTimeout"), KeyValueConfigurationElement).Value
+            Me.txtTimeout.Text = appSettings.Settings("SessionTimeout").Value
 
             ' ReadIdentity
             Me.txtIdentityAdmin.Text = idSection.UserName
@@ -118,17 +118,17 @@ Partial Public Class Settings
             Me.txtConnectionPassword.Attributes("value") = membershipSection.Providers("MyADMembershipProvider").Parameters("connectionPassword")
 
             'One Click Reset settings
-            If Boolean.Parse(DirectCast(appSettings.Settings("OneClickReset"), KeyValueConfigurationElement).Value) Then
+            If Boolean.Parse(appSettings.Settings("OneClickReset").Value) Then
                 'OCR is enabled so set flag
                 _LoadingFlag = True
                 Me.chkOCR.Checked = True
                 'force OCR NewPassword checkbox
-                Me.chkOCRForce.Checked = CBool(DirectCast(appSettings.Settings("OneClickResetForce"), KeyValueConfigurationElement).Value)
+                Me.chkOCRForce.Checked = CBool(appSettings.Settings("OneClickResetForce").Value)
                 Me.chkOCRForce.Enabled = True
 
 
                 ' OCR New password
-                Me.txtOCRPassword.Attributes("value") = DirectCast(appSettings.Settings("OneClickResetPassword"), KeyValueConfigurationElement).Value
+                Me.txtOCRPassword.Attributes("value") = appSettings.Settings("OneClickResetPassword").Value
                 Me.txtOCRPassword.Enabled = True
                 _LoadingFlag = False
 
@@ -165,25 +165,24 @@ Partial Public Class Settings
         Dim membershipSection As MembershipSection = CType(config.GetSection("system.web/membership"), MembershipSection)
 
         ' Write the settings
-        DirectCast(appSettings.Settings("DomainAdmin"), KeyValueConfigurationElement).Value = Me.txtAdmin.Text
-        DirectCast(appSettings.Settings("DomainPassword"), KeyValueConfigurationElement).Value = Me.txtPassword.Text
+        appSettings.Settings("DomainAdmin").Value = Me.txtAdmin.Text
+        appSettings.Settings("DomainPassword").Value = Me.txtPassword.Text
         connectionStrings.ConnectionStrings("ADConnectionString").ConnectionString = Me.txtDomain.Text
 
         'One click reset settings
-        DirectCast(appSettings.Settings("OneClickReset"), KeyValueConfigurationElement).Value = Me.chkOCR.Checked.ToString
-        DirectCast(appSettings.Settings("OneClickResetForce"), KeyValueConfigurationElement).Value = Me.chkOCRForce.Checked.ToString
-        DirectCast(appSettings.Settings("OneClickResetPassword"), KeyValueConfigurationElement).Value = Me.txtOCRPassword.Text
+        appSettings.Settings("OneClickReset").Value = Me.chkOCR.Checked.ToString
+        appSettings.Settings("OneClickResetForce").Value = Me.chkOCRForce.Checked.ToString
+        appSettings.Settings("OneClickResetPassword").Value = Me.txtOCRPassword.Text
 
-        Dim selectedvalue As String = DirectCast(appSettings.Settings("MaskPassword"), KeyValueConfigurationElement).Value
         If Me.RadioButtonList1.Items(0).Selected Then
-            DirectCast(appSettings.Settings("MaskPassword"), KeyValueConfigurationElement).Value = "yes"
+            appSettings.Settings("MaskPassword").Value = "yes"
         Else
-            DirectCast(appSettings.Settings("MaskPassword"), KeyValueConfigurationElement).Value = "no"
+            appSettings.Settings("MaskPassword").Value = "no"
         End If
      
 
         DirectCast(appSettings.Settings("SerialNumber"), KeyValueConfigurationElement).Value = Me.txtSerialNo.Text
-        DirectCast(appSettings.Settings("SessionTimeout"), KeyValueConfigurationElement).Value = Me.txtTimeout.Text
+        appSettings.Settings("SessionTimeout").Value = Me.txtTimeout.Text
 
         ' WriteIdentity
         idSection.UserName = Me.txtIdentityAdmin.Text

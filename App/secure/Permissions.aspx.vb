@@ -157,11 +157,10 @@ Partial Class secure_Permissions
         Me.ViewState("mydata") = dt
 
         Dim xmlFile As String = Server.MapPath("~/App_Data/domainpolicy.xml")
-        Dim impersonation As BraleTo.ADS.Impersonator = Nothing
 
         ' The file writes run under the configured domain account. Undo switches back afterwards,
         ' also when a write fails.
-        impersonation = New BraleTo.ADS.Impersonator(ConfigurationManager.AppSettings("DomainAdmin"), obAdsi.GetDomainName, ConfigurationManager.AppSettings("DomainPassword"))
+        Dim impersonation As New BraleTo.ADS.Impersonator(ConfigurationManager.AppSettings("DomainAdmin"), obAdsi.GetDomainName, ConfigurationManager.AppSettings("DomainPassword"))
         impersonation.Impersonate()
         Try
             'Save to xml file

@@ -74,7 +74,6 @@ Public Class secure_SearchUsers
 
         Select Case strAction
             Case "ResetForm"
-                Dim strErr As String = ""
                 Dim objGridViewRow As GridViewRow
                 Dim chkEnable, chkLock As CheckBox
                 Dim lblUserName As Label
@@ -111,7 +110,6 @@ Public Class secure_SearchUsers
 
             Case "OCReset"
                 ' called when clicking Unlock & Reset
-                Dim strErr As String = ""
                 Dim objGridViewRow As GridViewRow
                 Dim chkEnable, chkLock As CheckBox
                 Dim lblUserName As Label
@@ -261,12 +259,12 @@ Public Class secure_SearchUsers
     End Sub
 
     ''' <summary>
-    ''' struser is the operator and struser1 the target account. A rule row in domainpolicy.xml
+    ''' struser is the operator and strTargetUser the target account. A rule row in domainpolicy.xml
     ''' names an operator entity ("User:x" or "Group:x") and, in its second column, a scope
     ''' ("Group:y" or "OU:y"). The result is True as soon as the target is in any scope granted to
     ''' the operator. No schema file or no rows gives False, and any other scope prefix is ignored.
     ''' </summary>
-    Private Function CheckPermission(ByVal groupCol As System.Collections.Specialized.StringCollection, ByVal struser As String, ByVal struser1 As String) As Boolean
+    Private Function CheckPermission(ByVal groupCol As System.Collections.Specialized.StringCollection, ByVal struser As String, ByVal strTargetUser As String) As Boolean
 
         Dim vdt As New System.Data.DataTable("domainpolicy")
         Dim vstrFile As String = Server.MapPath("~/App_Data/domainpolicy.xsd")
@@ -283,11 +281,11 @@ Public Class secure_SearchUsers
                 drs = vdt.Select("EntityName='User:" + Replace(struser, "'", "''") + "'")
                 For Each dr1 As System.Data.DataRow In drs
                     If dr1(1).ToString().IndexOf("Group:") = 0 Then
-                        If obAdsi.IsUserInGroup(struser1, dr1(1).ToString().Replace("Group:", "")) = True Then
+                        If obAdsi.IsUserInGroup(strTargetUser, dr1(1).ToString().Replace("Group:", "")) = True Then
                             Return True
                         End If
                     ElseIf dr1(1).ToString().IndexOf("OU:") = 0 Then
-                        If obAdsi.IsUserInOU(struser1, dr1(1).ToString().Replace("OU:", "")) = True Then
+                        If obAdsi.IsUserInOU(strTargetUser, dr1(1).ToString().Replace("OU:", "")) = True Then
                             Return True
                         End If
                     End If
@@ -298,11 +296,11 @@ Public Class secure_SearchUsers
                     drs = vdt.Select("EntityName='Group:" + Replace(sGroup, "'", "''") + "'")
                     For Each dr1 As System.Data.DataRow In drs
                         If dr1(1).ToString().IndexOf("Group:") = 0 Then
-                            If obAdsi.IsUserInGroup(struser1, dr1(1).ToString().Replace("Group:", "")) = True Then
+                            If obAdsi.IsUserInGroup(strTargetUser, dr1(1).ToString().Replace("Group:", "")) = True Then
                                 Return True
                             End If
                         ElseIf dr1(1).ToString().IndexOf("OU:") = 0 Then
-                            If obAdsi.IsUserInOU(struser1, dr1(1).ToString().Replace("OU:", "")) = True Then
+                            If obAdsi.IsUserInOU(strTargetUser, dr1(1).ToString().Replace("OU:", "")) = True Then
                                 Return True
                             End If
                         End If

@@ -43,14 +43,11 @@ Public Class secure_ViewLog
                 dr = vdt.NewRow()
                 dr.ItemArray = strArr
                 vdt.Rows.Add(dr)
-                dr = vdt.NewRow()
             Loop
         Finally
             myFileReader.Close()
         End Try
         myFileReader.Dispose()
-
-        myFileReader = Nothing
 
         If vdt.Rows.Count = 0 Then vdt.Rows.Add()
         Return vdt

@@ -44,7 +44,7 @@ Partial Class secure_Reset
         End If
     End Sub
     '==========================================================================
-    Protected Sub btnbtnRandom_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRandom.Click
+    Protected Sub btnRandom_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnRandom.Click
         Dim intUpper As Integer
         Dim intLower As Integer
         ' Session("Policy") is written only when Page_Load finds a PSO for the user; otherwise the
@@ -80,7 +80,7 @@ Partial Class secure_Reset
 
     ' Generates a random password.
     '==========================================================================
-    Function GeneratePassword(ByVal strCharacters As String, ByVal intLength As String) As String
+    Function GeneratePassword(ByVal strCharacters As String, ByVal intLength As Integer) As String
         Dim i As Integer
         Dim strPassword As String
         Dim intRnd As Integer
@@ -164,10 +164,10 @@ Partial Class secure_Reset
                 Me.lblEnable.ForeColor = Color.Gray
             End If
 
-            Dim UserPath As String = ""
+            Dim strError As String = ""
             Dim policy As PasswordSecurityPolicy = Nothing
             Dim userPolicy As String
-            Dim de As System.DirectoryServices.DirectoryEntry = obAdsi.GetUser(SelectedUser, UserPath)
+            Dim de As System.DirectoryServices.DirectoryEntry = obAdsi.GetUser(SelectedUser, strError)
             If (de IsNot Nothing) Then policy = obAdsi.GetPSO(de)
             If (de IsNot Nothing) Then de.Dispose()
             userPolicy = ""
@@ -247,7 +247,7 @@ Partial Class secure_Reset
     End Sub
 
     '==========================================================================
-    Protected Sub btnChangePW_Click1(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnChangePW.Click
+    Protected Sub btnChangePW_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnChangePW.Click
         ' Visible is kept in view state, so the form stays shown until a reset hides it again.
         PanelReset.Visible = True
 
