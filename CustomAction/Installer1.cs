@@ -84,7 +84,7 @@ namespace CustomAction {
                     try {
                         // The fallback always uses LocalSystem and auto start, and passing true
                         // leaves periodic recycling untouched.
-                        CreateAppPool("localhost", Context.Parameters["APPPOOL"].ToString(), "", "", true);
+                        CreateAppPool(strServer, appPoolName, "", "", true);
                     }
                     catch (Exception ex) { }
                 }
